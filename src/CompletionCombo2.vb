@@ -14,7 +14,7 @@ Public Class CompletionCombo2 : Inherits System.Windows.Forms.ComboBox
     Dim itm As Int32
     Dim s As String
     Select Case e.KeyChar
-      Case Chr(Keys.Enter), Chr(Keys.Escape), Chr(Keys.PageUp), Chr(Keys.PageDown), Chr(Keys.Home), Chr(Keys.Right), Chr(Keys.Left), Chr(Keys.End)
+      Case Chr(Keys.Enter), Chr(Keys.Escape)
         e.Handled = False
         Dim backupString As String = ""
         If Me.SelectedIndex < 0 Then
@@ -54,6 +54,10 @@ Public Class CompletionCombo2 : Inherits System.Windows.Forms.ComboBox
 
         ' Back and "." reach the base control with Handled False, so it deletes or inserts the
         ' character itself.
+        MyBase.OnKeyPress(e)
+
+      Case Chr(0) To Chr(31), Chr(127)
+        ' Other control characters, such as Ctrl+V or Ctrl+A, go on unhandled to the base control.
         MyBase.OnKeyPress(e)
 
       Case Else
@@ -114,6 +118,7 @@ Public Class CompletionCombo2 : Inherits System.Windows.Forms.ComboBox
         End If
       End If
     End If
+    MyBase.OnKeyDown(e)
   End Sub
 
 End Class

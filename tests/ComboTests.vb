@@ -102,6 +102,11 @@ Public Class ComboTests
     Assert.Equal(-1, combo.SelectedIndex)
     Assert.Equal("Aprx", combo.Text)
     Assert.Equal(4, combo.SelectionStart)
+    ' "!" shares its code with Keys.PageUp, and Ctrl+V sends a control character.
+    Assert.True(combo.Press("!"c))
+    Assert.Equal("Aprx!", combo.Text)
+    Assert.False(combo.Press(Chr(22)))
+    Assert.Equal("Aprx!", combo.Text)
   End Sub
 
   <Fact>
@@ -134,9 +139,12 @@ Public Class ComboTests
   <Fact>
   Public Sub J6_UpDownHandledOnlyWhenOpeningTheList()
     Dim combo As Combo2 = Host(Of Combo2)()
+    Dim downs As Integer = 0
+    AddHandler combo.KeyDown, Sub() downs += 1
     Assert.True(combo.Down(Keys.Down))
     Assert.True(combo.DroppedDown)
     Assert.False(combo.Down(Keys.Up))
+    Assert.Equal(2, downs)
   End Sub
 
 End Class
