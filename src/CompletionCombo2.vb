@@ -70,18 +70,17 @@ Public Class CompletionCombo2 : Inherits System.Windows.Forms.ComboBox
         ' gives s = "App" and curPos 3.
         s = Me.Text.Substring(0, curPos) & e.KeyChar.ToString
         curPos += 1
-        Dim s1 As String = s.Substring(0, curPos)
-        ' Tries an exact item match first, then the first item starting with s1.
-        itm = Me.FindStringExact(s1)
+        ' Tries an exact item match first, then the first item starting with s.
+        itm = Me.FindStringExact(s)
         If itm = -1 Then
-          itm = Me.FindString(s1)
+          itm = Me.FindString(s)
         End If
         If itm > -1 Then
-          If Me.GetItemText(Me.Items(itm)).ToLower.StartsWith(s1.ToLower) Then
+          If Me.GetItemText(Me.Items(itm)).ToLower.StartsWith(s.ToLower) Then
             Me.SelectedIndex = itm
             ' Selects the completed remainder so the next key replaces it. For example, typing
             ' "App" with "Apple" in the list selects "le".
-            Me.SelectionStart = s1.Length
+            Me.SelectionStart = s.Length
             Me.SelectionLength = Me.Text.Length - Me.SelectionStart
             e.Handled = True
             MyBase.OnKeyPress(e)
