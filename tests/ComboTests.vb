@@ -1,5 +1,5 @@
 ''' <summary>
-''' One test a job: each control is hosted on a shown Form, and keys reach it as the keyboard
+''' Tests of the two controls: each is hosted on a shown Form, and keys reach it as the keyboard
 ''' sends them: KeyDown, then KeyPress, then the TextChanged of the edit.
 ''' </summary>
 Public Class ComboTests
@@ -55,7 +55,7 @@ Public Class ComboTests
   End Function
 
   <Fact>
-  Public Sub J1_ExactMatchSelectsItemInItsCase()
+  Public Sub ExactMatchSelectsItemInItsCase()
     Dim combo As Combo1 = Host(Of Combo1)()
     Dim changes As Integer = 0
     AddHandler combo.TextChanged, Sub() changes += 1
@@ -72,7 +72,7 @@ Public Class ComboTests
   End Sub
 
   <Fact>
-  Public Sub J2_NoCompletionAfterBackOrDelete()
+  Public Sub NoCompletionAfterBackOrDelete()
     Dim combo As Combo1 = Host(Of Combo1)()
     combo.Type(Keys.Back, "apple")
     Assert.Equal(-1, combo.SelectedIndex)
@@ -87,7 +87,7 @@ Public Class ComboTests
   End Sub
 
   <Fact>
-  Public Sub J3_PrefixCompletionWhileTyping()
+  Public Sub PrefixCompletionWhileTyping()
     Dim combo As Combo2 = Host(Of Combo2)()
     Assert.True(combo.Press("a"c))
     Assert.Equal(3, combo.SelectedIndex)
@@ -110,7 +110,7 @@ Public Class ComboTests
   End Sub
 
   <Fact>
-  Public Sub J4_CommitKeysCloseTheList()
+  Public Sub CommitKeysCloseTheList()
     Dim combo As Combo2 = Host(Of Combo2)()
     combo.Press("x"c)
     Assert.True(combo.Press(Chr(Keys.Escape)))
@@ -127,7 +127,7 @@ Public Class ComboTests
   End Sub
 
   <Fact>
-  Public Sub J5_BackAndDotOpenTheListUnhandled()
+  Public Sub BackAndDotOpenTheListUnhandled()
     Dim combo As Combo2 = Host(Of Combo2)()
     Assert.False(combo.Press(Chr(Keys.Back)))
     Assert.True(combo.DroppedDown)
@@ -137,7 +137,7 @@ Public Class ComboTests
   End Sub
 
   <Fact>
-  Public Sub J6_UpDownHandledOnlyWhenOpeningTheList()
+  Public Sub UpDownHandledOnlyWhenOpeningTheList()
     Dim combo As Combo2 = Host(Of Combo2)()
     Dim downs As Integer = 0
     AddHandler combo.KeyDown, Sub() downs += 1
